@@ -34,6 +34,7 @@ Public Class EditColorParameter
             ' It also ends the RGB and HSV write-back chain.
             If _A <> Value Then
                 _A = Value
+                RaisePropertyChanged("Brush")
                 RaisePropertyChanged()
             End If
         End Set
@@ -48,6 +49,7 @@ Public Class EditColorParameter
         Set
             If _R <> Value Then
                 _R = Value
+                RaisePropertyChanged("Brush")
                 RaisePropertyChanged()
                 Call RGB2HSV()
             End If
@@ -63,6 +65,7 @@ Public Class EditColorParameter
         Set
             If _G <> Value Then
                 _G = Value
+                RaisePropertyChanged("Brush")
                 RaisePropertyChanged()
                 Call RGB2HSV()
             End If
@@ -78,10 +81,20 @@ Public Class EditColorParameter
         Set
             If _B <> Value Then
                 _B = Value
+                RaisePropertyChanged("Brush")
                 RaisePropertyChanged()
                 Call RGB2HSV()
             End If
         End Set
+    End Property
+
+    ' 描画ブラシ(A, R, G, B の色)
+    ' Each channel raises Brush before its own notification: that notification moves the slider,
+    ' whose ValueChanged handler reads the brush at once.
+    Public ReadOnly Property Brush As SolidColorBrush
+        Get
+            Return New SolidColorBrush(Color.FromArgb(A, R, G, B))
+        End Get
     End Property
 
     '--------------------------------------

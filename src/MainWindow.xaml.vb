@@ -384,14 +384,15 @@ Public Class MainWindow
     ''' 対象要素のチャンネル値を設定します。
     ''' </summary>
     Private Sub ChannelGradation_MouseLeftButtonDown(sender As Object, e As MouseButtonEventArgs) Handles rctGradationA.MouseLeftButtonDown, rctGradationB.MouseLeftButtonDown, rctGradationG.MouseLeftButtonDown, rctGradationR.MouseLeftButtonDown, rctGradationH.MouseLeftButtonDown, rctGradationS.MouseLeftButtonDown, rctGradationV.MouseLeftButtonDown
-        ' Each gradation bar is as wide in pixels as its slider's range (255, or 360 for H), so
-        ' the click X is the channel value itself. For example, a click 100 px into H gives 100.
+        ' Each gradation bar is as wide in pixels as its slider's range (255, 360 for H, 100 for S
+        ' and V), so the click X is the channel value itself. For example, a click 100 px into H
+        ' gives 100.
         Me.GradationBarTargetTable(DirectCast(sender, Shapes.Rectangle).Name).Value = e.GetPosition(sender).X
     End Sub
     ''' <summary>
     ''' クリックされた番号に対してステップ値を加減算し、その結果を対象の号数に設定します。
     ''' </summary>
-    ''' <param name="e">イベントのアップダウン（0;Up 1;Down）・情報を保持</param>
+    ''' <param name="e">イベントのアップダウン（1;Up -1;Down）・情報を保持</param>
     Private Sub udbColorChannel_Click(sender As Object, e As UpDownEventArgs) Handles udbChA.Click, udbChR.Click, udbChG.Click, udbChB.Click, udbChH.Click, udbChS.Click, udbChV.Click
         With UpDownButtonTargetTable(DirectCast(sender, UpDownButton).Name)
             ' The result is clamped to the slider's range, so a step past either end stops at the
@@ -403,7 +404,7 @@ Public Class MainWindow
     ''' <summary>
     ''' クリックされた加減算記号にとって無駄のないように、ステップ値を加減算して色値に割り当てます。
     ''' </summary>
-    ''' <param name="e">イベントのアップダウン（0;Up 1;Down）・情報を保持</param>
+    ''' <param name="e">イベントのアップダウン（1;Up -1;Down）・情報を保持</param>
     Private Sub udbChRGB_Click(sender As Object, e As UpDownEventArgs) Handles udbChRGB.Click
         With EditColor
             Select Case e.UpDown
@@ -846,7 +847,7 @@ Public Class MainWindow
         ' Children(0) is btnOutputStatus from the XAML. Its Tag of -1 keeps the loop below from
         ' overwriting the name set here.
         DirectCast(Me.wppOutput.Children(0), Button).Content = text
-        Dim Known As Drawing.KnownColor
+        Dim Known As System.Drawing.KnownColor
         Dim Marge As System.Drawing.Color
         ' Text that parses as a KnownColor name, e.g. "Red", uses that named colour, so {13}
         ' becomes "red". Status text like "#FF336699" fails the parse and falls back to EditColor,

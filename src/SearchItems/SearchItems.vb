@@ -125,4 +125,39 @@ Namespace SearchItems
 
     End Class
 
+    '/ 検索区分
+    Public Enum SearchTypeID
+        Nearness
+        Name
+        DirectInput
+    End Enum
+
+    '/ 色区分(各値が別のビット)
+    <Flags>
+    Public Enum ColorTypeFlag
+        Unknown = 0
+        MediaColor = 1
+        WindowsSystemColor = 2
+        DrawingColor = 4
+        Other = 8
+    End Enum
+
+    '/ 一致レベル(Ignore のみ 0)
+    Public Enum MatchingLevel
+        Ignore = 0
+        Whole
+        Starts
+        Include
+    End Enum
+
+    '/ 近似値の昇順(近い順)に並べる比較子
+    Public Class ColorNearnessSorter
+        Implements IComparer(Of ResultItem)
+
+        Public Function Compare(x As ResultItem, y As ResultItem) As Integer _
+                        Implements IComparer(Of ResultItem).Compare
+            Return x.Nearness.CompareTo(y.Nearness)
+        End Function
+    End Class
+
 End Namespace
