@@ -93,7 +93,7 @@ Public Class MainWindow
         Next
         'その他・カラー生成
         For Index As Integer = 0 To 15
-            Me.wppOtherColorChip.Children.Add(ColorChipMaker($"QBColor({Index:D})", ColorFormHex32(QBColor(Index), False)))
+            Me.wppOtherColorChip.Children.Add(ColorChipMaker($"QBColor({Index:D})", ColorTransformer(System.Drawing.ColorTranslator.FromWin32(QBColor(Index)))))
         Next
         For Index As Integer = 0 To 15
             ' Choose is 1-based, hence 1 + Index, and each channel row must list 16 values. Entry
