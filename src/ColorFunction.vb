@@ -236,18 +236,15 @@ Public Class ColorFunction
     End Function
 
     Public Shared Function Merge(dst As Color, src As Color) As Color
-        ' This is the "over" operation on straight-alpha scRGB values. If both inputs are fully
-        ' transparent, newA is 0 and the division yields NaN, which makes the Byte conversion
-        ' throw.
+        ' This is the "over" operation on straight-alpha scRGB values, and FromScRgb turns the
+        ' linear result back into sRGB bytes, so an opaque gray 128 stays 128. If both inputs are
+        ' fully transparent, newA is 0 and the division yields NaN, which FromScRgb writes as 0.
         Dim newA = src.ScA + dst.ScA * (1.0F - src.ScA)
         Dim newR = (src.ScR * src.ScA + dst.ScR * dst.ScA * (1.0F - src.ScA)) / newA
         Dim newG = (src.ScG * src.ScA + dst.ScG * dst.ScA * (1.0F - src.ScA)) / newA
         Dim newB = (src.ScB * src.ScA + dst.ScB * dst.ScA * (1.0F - src.ScA)) / newA
 
-        Return Color.FromArgb(CType(255.0F * newA, System.Byte),
-                              CType(255.0F * newR, System.Byte),
-                              CType(255.0F * newG, System.Byte),
-                              CType(255.0F * newB, System.Byte))
+        Return Color.FromScRgb(newA, newR, newG, newB)
     End Function
 
 End Class

@@ -131,6 +131,7 @@ Public Class EditColorParameter
                 _S = Value
                 Errors("S") = If(Value < 0 OrElse Value > 1.0F,
                                  "0.0～1.0の範囲で入力してください。", Nothing)
+                If Errors("S") Is Nothing Then Errors("S100") = Nothing
                 RaisePropertyChanged()
                 ' S100 is derived from S, so its bindings need their own notification. For
                 ' example, S = 0.25 shows as 25.
@@ -151,6 +152,7 @@ Public Class EditColorParameter
                 _V = Value
                 Errors("V") = If(Value < 0 OrElse Value > 1.0F,
                                  "0.0～1.0の範囲で入力してください。", Nothing)
+                If Errors("V") Is Nothing Then Errors("V100") = Nothing
                 RaisePropertyChanged()
                 RaisePropertyChanged("V100")
                 Call HSV2RGB()
@@ -165,7 +167,8 @@ Public Class EditColorParameter
         End Get
         Set
             ' The percent box keeps its own error key, and this is set before S changes, so the
-            ' text is ready when S raises its notifications.
+            ' text is ready when S raises its notifications. A valid S from the S or RGB path
+            ' clears it.
             Errors("S100") = If(Value < 0 OrElse Value > 100,
                                 "0～100の範囲で入力してください。", Nothing)
             S = Value / 100

@@ -798,9 +798,13 @@ Public Class MainWindow
     Private Sub btnDoppelganger_Click(sender As Object, e As RoutedEventArgs) Handles btnDoppelganger.Click
         Dim Param As New StringBuilder
         ' These arguments match what MainWindow_ContentRendered reads: the status text without "#"
-        ' (hex or a colour name), then background, foundation and memory in hex. The query is
-        ' quoted so its spaces survive argument splitting.
-        Param.Append(String.Format("{0}={1},{2},{3},{4}", INITIAL_PALLET, btnOutputStatus.Content.ToString.Replace("#", ""), ColorToHex32(DirectCast(rctBack.Fill, SolidColorBrush).Color).ToString("X"), ColorToHex32(DirectCast(rctFoundation.Fill, SolidColorBrush).Color).ToString("X"), ColorToHex32(DirectCast(rctMemory.Fill, SolidColorBrush).Color).ToString("X")))
+        ' (hex or a colour name), then background, foundation and memory in hex. A name that the
+        ' index does not hold, such as a GDI+ or QBColor chip's, goes as the edit colour in hex,
+        ' since SelectName could not find it. The query is quoted so its spaces survive argument
+        ' splitting.
+        Dim EditName As String = btnOutputStatus.Content.ToString.Replace("#", "")
+        If Not lstIndex.ItemsSource.Cast(Of Object).Any(Function(n) DirectCast(n.Name, String).Equals(EditName, StringComparison.CurrentCultureIgnoreCase)) Then EditName = ColorToHex32(DirectCast(rctMix.Fill, SolidColorBrush).Color).ToString("X")
+        Param.Append(String.Format("{0}={1},{2},{3},{4}", INITIAL_PALLET, EditName, ColorToHex32(DirectCast(rctBack.Fill, SolidColorBrush).Color).ToString("X"), ColorToHex32(DirectCast(rctFoundation.Fill, SolidColorBrush).Color).ToString("X"), ColorToHex32(DirectCast(rctMemory.Fill, SolidColorBrush).Color).ToString("X")))
         Param.Append(String.Format(" {0}={1}", INITIAL_STEP, Me.sldStep.Value))
         Param.Append(String.Format(" {0}={1}", INITIAL_VISIBLE, Me.FamilyChecker.GetFlag))
         Param.Append(String.Format(" {0}={1}", INITIAL_SWITCH, Me.OptionChecker.GetFlag))
