@@ -188,11 +188,11 @@ Public Class ColorFunction
     Public Shared Sub Complementary(ByRef R As Byte, ByRef G As Byte, ByRef B As Byte)
         ' Each result is max + min - channel, which stays between 0 and 255. For example, (255,
         ' 128, 0) becomes (0, 127, 255).
-        Dim Old As Integer = CInt(Math.Max(Math.Max(R, G), B)) + Math.Min(Math.Min(R, G), B)
+        Dim MaxPlusMin As Integer = CInt(Math.Max(Math.Max(R, G), B)) + Math.Min(Math.Min(R, G), B)
 
-        R = CByte(Old - R)
-        G = CByte(Old - G)
-        B = CByte(Old - B)
+        R = CByte(MaxPlusMin - R)
+        G = CByte(MaxPlusMin - G)
+        B = CByte(MaxPlusMin - B)
     End Sub
 
     Public Shared Sub Lighten(ByRef r As Byte, ByRef g As Byte, ByRef b As Byte)
