@@ -71,13 +71,13 @@ Namespace SearchItems
 
         '/ コンストラクタ(色名検索用)
         Sub New(naming As String, coloring As Color, typing As ColorTypeFlag,
-                between As MatchingLevel)
+                matching As MatchingLevel)
             Me._Search = SearchTypeID.Name
 
             Me._Name = naming
             Me._Color = coloring
             Me._Type = typing
-            Me._Level = between
+            Me._Level = matching
             Me._Nearness = 0
         End Sub
 
