@@ -397,8 +397,7 @@ Public Class MainWindow
         With UpDownButtonTargetTable(DirectCast(sender, UpDownButton).Name)
             ' The result is clamped to the slider's range, so a step past either end stops at the
             ' end. For example, 250 plus a step of 10 gives 255.
-            Dim Temporary As Double = .Value + CInt(e.UpDown) * sldStep.Value
-            .Value = Math.Max(.Minimum, Math.Min(Temporary, .Maximum))
+            .Value = Math.Max(.Minimum, Math.Min(.Value + CInt(e.UpDown) * sldStep.Value, .Maximum))
         End With
     End Sub
     ''' <summary>
