@@ -608,7 +608,7 @@ Public Class MainWindow
     ''' 検索文字列が16進数文字列の場合、アルファの有無で処理は変化します。
     ''' </summary>
     Private Sub DirectInput()
-        Dim RedBlue As Boolean
+        Dim Parsed As Boolean
         Dim HexStyle As Boolean
         Dim HexValue As Integer
         ' A leading space or sign means decimal with HexStyle True, e.g. "+16711680" is &HFF0000.
@@ -616,13 +616,13 @@ Public Class MainWindow
         ' False, "80FF8000" gives True.
         Select Case Me.txtQuery.Text.First
             Case " "c, "+"c, "-"c
-                RedBlue = Integer.TryParse(Me.txtQuery.Text, Globalization.NumberStyles.Integer, Nothing, HexValue)
+                Parsed = Integer.TryParse(Me.txtQuery.Text, Globalization.NumberStyles.Integer, Nothing, HexValue)
                 HexStyle = True
             Case Else
-                RedBlue = Integer.TryParse(Me.txtQuery.Text, Globalization.NumberStyles.HexNumber, Nothing, HexValue)
+                Parsed = Integer.TryParse(Me.txtQuery.Text, Globalization.NumberStyles.HexNumber, Nothing, HexValue)
                 HexStyle = (Me.txtQuery.Text.Length > 6)
         End Select
-        If RedBlue Then
+        If Parsed Then
             Me.lstResult.ItemsSource = {New ResultItem(ColorFormHex32(HexValue, HexStyle))}
         End If
     End Sub
