@@ -50,11 +50,12 @@ Public Class ColorFunctionTests
         Assert.Equal(New Byte() {110, 11, 0}, {R, G, B})
     End Sub
 
+    ' Darker button. Rounding keeps 1 at 1.
     <Fact>
     Public Sub DarkerButton()
-        Dim R As Byte = 110, G As Byte = 11, B As Byte = 0
+        Dim R As Byte = 110, G As Byte = 11, B As Byte = 1
         ColorFunction.Derken(R, G, B)
-        Assert.Equal(New Byte() {100, 10, 0}, {R, G, B})
+        Assert.Equal(New Byte() {100, 10, 1}, {R, G, B})
     End Sub
 
     <Fact>
@@ -100,13 +101,6 @@ Public Class ColorFunctionTests
         Dim R As Byte = 240, G As Byte = 100, B As Byte = 255
         ColorFunction.Lighten(R, G, B)
         Assert.Equal(New Byte() {240, 110, 255}, {R, G, B})
-    End Sub
-
-    <Fact>
-    Public Sub DerkenKeepsOneAtOne()
-        Dim R As Byte = 1, G As Byte = 1, B As Byte = 1
-        ColorFunction.Derken(R, G, B)
-        Assert.Equal(New Byte() {1, 1, 1}, {R, G, B})
     End Sub
 
 End Class
